@@ -154,10 +154,9 @@ Public Class clsKonverter
         RaiseEvent Meldung("übersprungen - " & Tabelle & ": " & ex.Message)
       End Try
     Next
-    ' After a cancel, no indexes are built.
-    If Not _Abbruch Then
-      ErzeugeAlleIndizes(Quelle, Ziel, Tabellen, Ergebnis)
-    End If
+    ' After a cancel, no indexes are built: the index pass checks it first and marks the run as
+    ' cancelled, also when the cancel came during the last table.
+    ErzeugeAlleIndizes(Quelle, Ziel, Tabellen, Ergebnis)
   End Sub
 
   Private Sub ErzeugeAlleIndizes(Quelle As SqlCeConnection, Ziel As clsSQLite, Tabellen As List(Of String), Ergebnis As clsKonvertierungsergebnis)

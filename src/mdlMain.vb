@@ -35,7 +35,7 @@ Module mdlMain
 
         'Ohne die Oberfläche, also im Konsolenbetrieb, hängen wir uns an eine
         'Konsole (ggfs. die des Aufrufers), um Hilfe und Fortschritt zu zeigen.
-        AttachConsole(cKonsoleDesAufrufers)
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then AttachConsole(cKonsoleDesAufrufers)
 
         Return StapelUmwandeln(lArguments)
 
