@@ -109,8 +109,7 @@ Public Class clsFensterTests
   <Fact>
   Public Sub Umwandeln_meldet_jede_Datei_und_die_Hinweise()
     Dim Ordner As String = NeuerOrdner()
-    Dim Kaputt As String = Path.Combine(Ordner, "Kaputt.dordalor")
-    File.WriteAllText(Kaputt, "Dies ist keine Datenbank, sondern ein Text, der lang genug für einen Kopf ist.")
+    Dim Kaputt As String = KeineDatenbank(Path.Combine(Ordner, "Kaputt.dordalor"))
     Using Fenster As New clsFenster
       Fenster.NimmDateienAuf({QuelleMitKonflikt(Path.Combine(Ordner, "Konflikt.dordalor")), Kaputt})
       Fenster.Knopf("btnUmwandeln").PerformClick()

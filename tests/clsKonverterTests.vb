@@ -66,8 +66,7 @@ Public Class clsKonverterTests
   <Fact>
   Public Sub Unlesbare_Quellen_melden_sich_und_lassen_das_alte_Ziel_stehen()
     Dim Ordner As String = NeuerOrdner()
-    Dim Quelle As String = Path.Combine(Ordner, "Text.dordalor")
-    File.WriteAllText(Quelle, "Dies ist keine Datenbank, sondern ein Text, der lang genug für einen Kopf ist.")
+    Dim Quelle As String = KeineDatenbank(Path.Combine(Ordner, "Text.dordalor"))
     File.WriteAllText(Path.Combine(Ordner, "Text.mbs"), "alt")
 
     Dim Ergebnis As clsKonvertierungsergebnis = New clsKonverter().Konvertiere(Quelle)

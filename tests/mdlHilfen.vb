@@ -50,6 +50,14 @@ Module mdlHilfen
   End Function
 
   ''' <summary>
+  ''' A text file under the name of an exchange database.
+  ''' </summary>
+  Function KeineDatenbank(Datei As String) As String
+    File.WriteAllText(Datei, "Dies ist keine Datenbank, sondern ein Text, der lang genug für einen Kopf ist.")
+    Return Datei
+  End Function
+
+  ''' <summary>
   ''' Artikel is declared in MultiBaseCS.Tabellen.txt with Preis as System.Double, so "1.5" and
   ''' "1.50" meet in the target's key and the table is skipped; Lager converts.
   ''' </summary>
