@@ -394,7 +394,7 @@ Public Class clsKonverter
   Private Shared Function SQLiteTyp(Typ As Type, Textlaenge As Integer) As String
     If Typ Is Nothing Then Return ""
     Select Case Typ.FullName.ToLower.Trim
-      Case "system.integer", "system.int", "system.int32", "system.int64"
+      Case "system.integer", "system.int", "system.int16", "system.int32", "system.int64"
         Return "INTEGER"
       Case "system.guid"
         Return "TEXT(38)"
@@ -404,7 +404,7 @@ Public Class clsKonverter
         Return "NUMERIC"
       Case "system.byte"
         Return "INTEGER"
-      Case "system.double"
+      Case "system.double", "system.single", "system.decimal"
         Return "REAL"
       Case "system.object", "system.byte[]"
         Return "BLOB"

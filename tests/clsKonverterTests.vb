@@ -12,18 +12,18 @@ Public Class clsKonverterTests
   Public Sub Uebertraegt_Aufbau_und_Zeilen()
     Dim Ordner As String = NeuerOrdner()
     Dim Quelle As String = Schreibe(Path.Combine(Ordner, "Kunden.dordalor"),
-      "CREATE TABLE Kunde (Nr int PRIMARY KEY, Name nvarchar(40) NOT NULL, Seit datetime, Bild image, Id uniqueidentifier)",
-      "INSERT INTO Kunde VALUES (1, 'Müller-Lüdenscheidt', '2024-02-29 13:45:00', x'00FF10', '{6F9619FF-8B86-D011-B42D-00C04FC964FF}'), (2, 'Öz', NULL, NULL, NULL)")
+      "CREATE TABLE Kunde (Nr int PRIMARY KEY, Name nvarchar(40) NOT NULL, Seit datetime, Bild image, Id uniqueidentifier, Menge smallint, Gewicht real, Betrag decimal(10, 2))",
+      "INSERT INTO Kunde VALUES (1, 'Müller-Lüdenscheidt', '2024-02-29 13:45:00', x'00FF10', '{6F9619FF-8B86-D011-B42D-00C04FC964FF}', 3, 0.5, 12.34), (2, 'Öz', NULL, NULL, NULL, NULL, NULL, NULL)")
 
     Dim Ergebnis As clsKonvertierungsergebnis = New clsKonverter().Konvertiere(Quelle)
 
     Assert.True(Ergebnis.Erfolgreich, Ergebnis.Fehlermeldung)
     Dim Ziel As String = Path.Combine(Ordner, "Kunden.mbs")
-    Assert.Equal("CREATE TABLE [Kunde] ([Nr] INTEGER NOT NULL, [Name] TEXT(40) NOT NULL, [Seit] DATETIME, [Bild] BLOB, [Id] TEXT(38), PRIMARY KEY ([Nr]))",
+    Assert.Equal("CREATE TABLE [Kunde] ([Nr] INTEGER NOT NULL, [Name] TEXT(40) NOT NULL, [Seit] DATETIME, [Bild] BLOB, [Id] TEXT(38), [Menge] INTEGER, [Gewicht] REAL, [Betrag] REAL, PRIMARY KEY ([Nr]))",
                  Lies(Ziel, "SELECT sql FROM sqlite_master WHERE name = 'Kunde'")(0)(0))
-    Dim Zeilen As List(Of Object()) = Lies(Ziel, "SELECT quote(Nr), quote(Name), date(Seit, '+1 day'), quote(Bild), quote(Id) FROM Kunde ORDER BY Nr")
-    Assert.Equal(New Object() {"1", "'Müller-Lüdenscheidt'", "2024-03-01", "X'00FF10'", "'{6f9619ff-8b86-d011-b42d-00c04fc964ff}'"}, Zeilen(0))
-    Assert.Equal(New Object() {"2", "'Öz'", DBNull.Value, "NULL", "NULL"}, Zeilen(1))
+    Dim Zeilen As List(Of Object()) = Lies(Ziel, "SELECT quote(Nr), quote(Name), date(Seit, '+1 day'), quote(Bild), quote(Id), typeof(Menge) || typeof(Gewicht) || typeof(Betrag) FROM Kunde ORDER BY Nr")
+    Assert.Equal(New Object() {"1", "'Müller-Lüdenscheidt'", "2024-03-01", "X'00FF10'", "'{6f9619ff-8b86-d011-b42d-00c04fc964ff}'", "integerrealreal"}, Zeilen(0))
+    Assert.Equal(New Object() {"2", "'Öz'", DBNull.Value, "NULL", "NULL", "nullnullnull"}, Zeilen(1))
   End Sub
 
   <Fact>
