@@ -260,24 +260,24 @@ Public Class clsKonverter
     If Daten.Rows.Count = 0 Then
       Return 0
     End If
-    Dim ErsteSpalte As New StringBuilder
-    Dim ErstePlatzhalter As New StringBuilder
+    Dim Spaltenliste As New StringBuilder
+    Dim Platzhalterliste As New StringBuilder
     ' Target types are looked up once per column, not once per row.
     Dim Feldtypen(Daten.Columns.Count - 1) As Type
     For Index As Integer = 0 To Daten.Columns.Count - 1
       If Index > 0 Then
-        ErsteSpalte.Append(", ")
-        ErstePlatzhalter.Append(", ")
+        Spaltenliste.Append(", ")
+        Platzhalterliste.Append(", ")
       End If
-      ErsteSpalte.Append("[" & Daten.Columns(Index).ColumnName & "]")
-      ErstePlatzhalter.Append("?")
+      Spaltenliste.Append("[" & Daten.Columns(Index).ColumnName & "]")
+      Platzhalterliste.Append("?")
       Feldtypen(Index) = SollTyp(Tabelle, Daten.Columns(Index).ColumnName)
     Next
     ' The CREATE TABLE ran before this BEGIN. A failed insert rolls back only the rows, so the
     ' empty table stays while being listed as skipped.
     Ziel.Ausfuehren("BEGIN")
     Try
-      Using Anweisung As clsSQLite.clsAnweisung = Ziel.Vorbereiten("INSERT INTO [" & Tabelle & "] (" & ErsteSpalte.ToString & ") VALUES (" & ErstePlatzhalter.ToString & ")")
+      Using Anweisung As clsSQLite.clsAnweisung = Ziel.Vorbereiten("INSERT INTO [" & Tabelle & "] (" & Spaltenliste.ToString & ") VALUES (" & Platzhalterliste.ToString & ")")
         For Each Zeile As DataRow In Daten.Rows
           For Index As Integer = 0 To Daten.Columns.Count - 1
             If Zeile.IsNull(Index) Then
