@@ -292,12 +292,12 @@ Partial Public Class frmHaupt
     'Arbeitet die Liste nacheinander ab und meldet den Fortschritt an die Oberfläche
     Private Sub FuehreStapelAus(Offen As List(Of clsDateieintrag))
 
-        Dim lGesamt As Integer = 0
+        Dim lBearbeitet As Integer = 0
         Dim lFehler As Integer = 0
 
         For Each oDatei As clsDateieintrag In Offen
 
-            lGesamt += 1
+            lBearbeitet += 1
 
             If _AbbruchAngefordert Then Exit For
 
@@ -311,10 +311,10 @@ Partial Public Class frmHaupt
             ' checks the form flag again before each file.
             _Konverter = New clsKonverter()
 
-            ' Copied per file so the handler shows this file's number even though lGesamt keeps
+            ' Copied per file so the handler shows this file's number even though lBearbeitet keeps
             ' changing.
-            Dim iIndex As Integer = lGesamt
-            AddHandler _Konverter.Fortschritt, Sub(sTabelle As String, lSchritt As Integer, lTabellen As Integer)
+            Dim iIndex As Integer = lBearbeitet
+            AddHandler _Konverter.Fortschritt, Sub(sTabelle As String, lSchritt As Integer, lGesamt As Integer)
 
                                                    ' Overall share done, counting each finished file as
                                                    ' one whole and the current file by its table step.
@@ -322,7 +322,7 @@ Partial Public Class frmHaupt
                                                    ' - 1 + 0.5) / 4 = 0.375, shown as 375 of 1000.
                                                    ' Math.Max keeps a file with zero tables from
                                                    ' dividing by zero.
-                                                   Dim dGesamt As Double = (iIndex - 1 + (CType(lSchritt, Double) / Math.Max(lTabellen, 1))) / Offen.Count
+                                                   Dim dGesamt As Double = (iIndex - 1 + (CType(lSchritt, Double) / Math.Max(lGesamt, 1))) / Offen.Count
 
                                                    Me.InOberflaeche(Sub()
                                                                         Me.ZeigeStand("Datei " & iIndex & " von " & Offen.Count & " · " & sTabelle)
@@ -356,7 +356,7 @@ Partial Public Class frmHaupt
         Dim bAbgebrochen As Boolean = _AbbruchAngefordert
 
         Me.InOberflaeche(Sub()
-                             Call Me.BeendeStapel(lGesamt, lFehler, bAbgebrochen)
+                             Call Me.BeendeStapel(lBearbeitet, lFehler, bAbgebrochen)
                          End Sub)
 
     End Sub
