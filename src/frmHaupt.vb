@@ -322,12 +322,12 @@ Partial Public Class frmHaupt
                                                    ' - 1 + 0.5) / 4 = 0.375, shown as 375 of 1000.
                                                    ' Math.Max keeps a file with zero tables from
                                                    ' dividing by zero.
-                                                   Dim dGesamt As Double = (iIndex - 1 + (CType(lSchritt, Double) / Math.Max(lGesamt, 1))) / Offen.Count
+                                                   Dim dGesamt As Double = (iIndex - 1 + (lSchritt / Math.Max(lGesamt, 1))) / Offen.Count
 
                                                    Me.InOberflaeche(Sub()
                                                                         Me.ZeigeStand("Datei " & iIndex & " von " & Offen.Count & " · " & sTabelle)
                                                                         ' Clamped because a Value above Maximum throws.
-                                                                        Me.prgFortschritt.Value = Math.Min(CInt(dGesamt * 1000.0), cFortschrittSchritte)
+                                                                        Me.prgFortschritt.Value = Math.Min(CInt(dGesamt * cFortschrittSchritte), cFortschrittSchritte)
                                                                     End Sub)
 
                                                End Sub

@@ -95,7 +95,7 @@ Module mdlMain
             Dim konverter As New clsKonverter()
             ' vbCr returns to the line start, so each table overwrites the last; PadRight(40)
             ' blanks leftovers of a longer earlier name up to 40 characters.
-            AddHandler konverter.Fortschritt, Sub(sTabelle As String, lNummer As Integer, lGesamt As Integer) Console.Write(vbCr & "  " & CStr(lNummer) & "/" & CStr(lGesamt) & " " & sTabelle.PadRight(40))
+            AddHandler konverter.Fortschritt, Sub(sTabelle As String, lNummer As Integer, lGesamt As Integer) Console.Write(vbCr & "  " & lNummer & "/" & lGesamt & " " & sTabelle.PadRight(40))
             Dim oErgebnis As clsKonvertierungsergebnis = konverter.Konvertiere(sQuelle, sZiel)
             ' Ends the progress line so the result starts on its own line.
             Console.WriteLine()
